@@ -22,7 +22,7 @@ Module E8E9Filter
         Dim Address As Integer = 0
         Dim Carry As Integer = 0
         For I As Integer = 0 To Last
-            If Flag = -1 Then
+            If Flag >= 0 Then
                 With E8E9Enc(Data(I), (Address >> ((3 - Flag) << 3)) And &HFF, Carry)
                     Data(I) = .Value
                     Carry = .Carry
@@ -46,7 +46,7 @@ Module E8E9Filter
         Dim Carry As Integer = 0
         Len -= 1
         For I As Integer = 0 To Len
-            If Flag = -1 Then
+            If Flag >= 0 Then
                 With E8E9Enc(Data(I), (Address >> ((3 - Flag) << 3)) And &HFF, Carry)
                     Data(I) = .Value
                     Carry = .Carry
@@ -69,7 +69,7 @@ Module E8E9Filter
         Dim Address As Integer = 0
         Dim Carry As Integer
         For I As Integer = 0 To Last
-            If Flag = -1 Then
+            If Flag >= 0 Then
                 With E8E9Dec(Data(I), (Address >> ((3 - Flag) << 3)) And &HFF, Carry)
                     Data(I) = .Value
                     Carry = .Carry
@@ -92,7 +92,7 @@ Module E8E9Filter
         Dim Carry As Integer
         Len -= 1
         For I As Integer = 0 To Len
-            If Flag = -1 Then
+            If Flag >= 0 Then
                 With E8E9Dec(Data(I), (Address >> ((3 - Flag) << 3)) And &HFF, Carry)
                     Data(I) = .Value
                     Carry = .Carry
@@ -126,7 +126,7 @@ Module E8E9Filter
                     ' Decoding that example gives &HF0 + &H20 + 0 = &H110, so &H10 comes back with
                     ' the same carry 1. Val never exceeds &H200, so the carry stays within 0 to 2.
                     Val = L + M + S
-                    E8E9Dec(L, M, S).Init(Val And &HFF, 2 - (Val >> 8))
+                    E8E9Dec(L, M, S).Init(Val And &HFF, Val >> 8)
                 Next
             Next
         Next
