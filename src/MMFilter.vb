@@ -40,24 +40,28 @@ Module MMFilter
     ' last four.
     For Pos As Int32 = 0 To LastPos
       Window = (Window << 8) Or Data(Pos)
-      If (Window And 4294967295UL) = 1380533830UL Then
-        ' Nine more bytes are read. The low half then holds the second tag, and the high half
-        ' holds the four bytes used as the block size.
-        For i As Int32 = 0 To 8
+      If (Window And 4294967295UL) = 1380533830UL AndAlso Pos + 8 <= LastPos Then
+        ' Eight more bytes are read. The low half then holds the second tag, and the high half
+        ' holds the little-endian size field, which counts the chunk less its first eight bytes.
+        For i As Int32 = 0 To 7
           Pos += 1
           Window = (Window << 8) Or Data(Pos)
         Next
         If (Window And 4294967295UL) = 1463899717L Then
-          ' The first tag began 12 bytes before Pos. For example, Pos = 40 with NextStart = 0
-          ' gives a 28-byte normal block, followed by the audio block at 28.
-          If NextStart < Pos - 12 Then
-            Blocks.Add(New BlockDescriptor(BlockTypes.Normal, CULng(NextStart), CULng(Pos - 12 - NextStart)))
+          ' The first tag began 11 bytes before Pos. For example, Pos = 40 with NextStart = 0
+          ' gives a 29-byte normal block, followed by the audio block at 29.
+          If NextStart < Pos - 11 Then
+            Blocks.Add(New BlockDescriptor(BlockTypes.Normal, CULng(NextStart), CULng(Pos - 11 - NextStart)))
           End If
-          Blocks.Add(New BlockDescriptor(BlockTypes.WaveAudio, CULng(Pos - 12), Window >> 32))
-          NextStart = Pos - 12 + CInt(Window >> 32)
+          Blocks.Add(New BlockDescriptor(BlockTypes.WaveAudio, CULng(Pos - 11), BitConverter.ToUInt32(Data, Pos - 7) + 8UL))
+          NextStart = Pos - 11 + CInt(BitConverter.ToUInt32(Data, Pos - 7) + 8UL)
         End If
       End If
     Next
+    If NextStart <= LastPos Then
+      Blocks.Add(New BlockDescriptor(BlockTypes.Normal, CULng(NextStart), CULng(LastPos + 1 - NextStart)))
+    End If
+    Result = Blocks.ToArray()
     Return Result
   End Function
 
