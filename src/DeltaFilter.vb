@@ -33,7 +33,7 @@ Module DeltaFilter
   '''	</summary>
   Public Sub DeltaEncode(ByRef Data() As Byte, _
                          ByVal Channels As Int32)
-    Dim Len_Renamed As Int32 = Data.Length - 1
+    Dim Last As Int32 = Data.Length - 1
 
     ' There is one previous byte per interleaved channel, starting at zero, so the first byte of
     ' each channel is stored unchanged. Channels must be at least 1.
@@ -41,7 +41,7 @@ Module DeltaFilter
     Dim CurChannel As Int32 = 0
 
     Dim LocalByte As Byte
-    For Pos As Int32 = 0 To Len_Renamed
+    For Pos As Int32 = 0 To Last
       LocalByte = Data(Pos)
       ' Byte i is differenced against byte i - Channels, which is the same channel of the
       ' previous sample.
@@ -85,12 +85,12 @@ Module DeltaFilter
   '''	</summary>
   Public Sub DeltaDecode(ByRef Data() As Byte, _
                          ByVal Channels As Int32)
-    Dim Len_Renamed As Int32 = Data.Length - 1
+    Dim Last As Int32 = Data.Length - 1
 
     Dim PrevByte(Channels - 1) As Byte
     Dim CurChannel As Int32 = 0
 
-    For Pos As Int32 = 0 To Len_Renamed
+    For Pos As Int32 = 0 To Last
       Data(Pos) = DeltaDec(Data(Pos), PrevByte(CurChannel))
       ' The restored byte, not the stored difference, becomes the predecessor, matching what the
       ' encoder kept. Decoding therefore must use the same Channels and start at the same byte.
