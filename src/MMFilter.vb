@@ -30,7 +30,6 @@ Module MMFilter
   '''	</summary>
   Private Function Divide(ByVal Data() As Byte) As BlockDescriptor()
     Dim Blocks As New Collection(Of BlockDescriptor)
-    Dim Result() As BlockDescriptor = Nothing
     Dim LastPos, NextStart As Int32
     Dim Window As UInt64 = 0UL
 
@@ -61,8 +60,7 @@ Module MMFilter
     If NextStart <= LastPos Then
       Blocks.Add(New BlockDescriptor(BlockTypes.Normal, CULng(NextStart), CULng(LastPos + 1 - NextStart)))
     End If
-    Result = Blocks.ToArray()
-    Return Result
+    Return Blocks.ToArray()
   End Function
 
 End Module
