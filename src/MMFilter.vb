@@ -39,14 +39,14 @@ Module MMFilter
     ' last four.
     For Pos As Int32 = 0 To LastPos
       Window = (Window << 8) Or Data(Pos)
-      If (Window And 4294967295UL) = 1380533830UL AndAlso Pos + 8 <= LastPos Then
+      If (Window And &HFFFFFFFFUL) = &H52494646UL AndAlso Pos + 8 <= LastPos Then
         ' Eight more bytes are read. The low half then holds the second tag, and the high half
         ' holds the little-endian size field, which counts the chunk less its first eight bytes.
         For i As Int32 = 0 To 7
           Pos += 1
           Window = (Window << 8) Or Data(Pos)
         Next
-        If (Window And 4294967295UL) = 1463899717L Then
+        If (Window And &HFFFFFFFFUL) = &H57415645UL Then
           ' The first tag began 11 bytes before Pos. For example, Pos = 40 with NextStart = 0
           ' gives a 29-byte normal block, followed by the audio block at 29.
           If NextStart < Pos - 11 Then
